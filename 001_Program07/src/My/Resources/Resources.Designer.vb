@@ -1,0 +1,47 @@
+Option Strict On
+Option Explicit On
+
+Imports System
+
+Namespace My.Resources
+    
+    '''<summary>
+    '''  ä“’èÇ≥ÇÍÇΩÇ∑ÇÈÇ…ï∂éöóÒÇÃÉçÅ[ÉJÉãÉCÉYÉhÅ@ÉäÉ\Å[ÉXÇ»Ç«ÅB
+    '''</summary>
+    <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "2.0.0.0"),  _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     Global.Microsoft.VisualBasic.HideModuleNameAttribute()>  _
+    Friend Module Resources
+        
+        Private resourceMan As Global.System.Resources.ResourceManager
+        
+        Private resourceCulture As Global.System.Globalization.CultureInfo
+        
+        '''<summary>
+        '''  ÇΩÇﬂÇ´ÇÃÉLÉÉÉbÉVÉÖ Instance Ç≤ãLéZéZçáÇΩÇé¿ëïÅÇΩÇ∑ÅB
+        '''</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Program07.Resources", GetType(Resources).Assembly)
+                    resourceMan = temp
+                End If
+                Return resourceMan
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Ç∑Ç◊ÇƒÇÃÉäÉ\Å[ÉXÉãÉbÉNÉAÉbÉvÉXÇ≈åªç›ÇÃÉXÉåÉbÉhÇÃ CurrentUICulture ÉvÉçÉpÉeÉBÇí¥âﬂÉçÅ[ÉhÇµÇ‹Ç∑ÅB
+        '''</summary>
+        <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
+        Friend Property Culture() As Global.System.Globalization.CultureInfo
+            Get
+                Return resourceCulture
+            End Get
+            Set
+                resourceCulture = value
+            End Set
+        End Property
+    End Module
+End Namespace
