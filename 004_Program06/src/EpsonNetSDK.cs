@@ -17,6 +17,8 @@ internal class EpsonNetSDK{
 	/// ERR_BASE rather than testing the sign.
 	/// </summary>
 	public const int ERR_BASE			= 0;				// normal end
+	public const int S_OK				= ERR_BASE;			// normal end
+	public const int ENS_SUCCESS		= ERR_BASE;			// normal end
 	public const int ERR_PARAMETER		= (-1);				// input parameter error
 	public const int ERR_INITIALIZE		= (-2);				// initialization failed
 	public const int ERR_NOTSUPPORT		= (-3);				// unsupported
@@ -311,6 +313,13 @@ internal class EpsonNetSDK{
 												out int BuffLen
 												); 
 
+	/// <summary>
+	/// The same call with GetParm as a pointer: to an ANSI string, or to a SPECIFIEDINFOOPTION
+	/// for "SPECIFIED_INFO".
+	/// </summary>
+	[DllImport("C:\\Program Files\\EpsonNet\\EpsonNetSDK\\EpsonNetSDK.dll", EntryPoint = "ENSGetInformation", ExactSpelling = true, SetLastError = true, CallingConvention = CallingConvention.StdCall)]
+	public static extern int ENSGetInformation(IntPtr PrnHandle, string Command, IntPtr GetParm, IntPtr GetBuff, out int BuffLen);
+
 
 	/// <summary>
 	/// Start device detection
@@ -367,6 +376,12 @@ internal class EpsonNetSDK{
 		out uint DeviceType,
 		byte[] ResultBuffer
 		);
+
+	/// <summary>
+	/// The same call with the timeout as a signed value: -1 waits without limit.
+	/// </summary>
+	[DllImport ( "C:\\Program Files\\EpsonNet\\EpsonNetSDK\\EpsonNetSDK.dll", EntryPoint = "ENSGetDiscoveryResult", ExactSpelling = true, SetLastError = true, CallingConvention = CallingConvention.StdCall )]
+	public static extern int ENSGetDiscoveryResult(int DiscoveryHandle, int TimeOut, out uint DeviceType, byte[] ResultBuffer);
 	
 	/// <summary>
 	/// Search termination
@@ -741,6 +756,15 @@ internal class EpsonNetSDK{
 		public SPECIFIEDINFOPARAM[] Param;	// parameter
 		[MarshalAs(UnmanagedType.ByValArray,SizeConst=4)]
 		public byte[] Reserved;	// reserve
+
+		/// <summary>
+		/// Allocates the arrays at their SizeConst lengths, so that Param can be written and the
+		/// structure marshaled.
+		/// </summary>
+		public void Initialize() {
+			Param = new SPECIFIEDINFOPARAM[6];
+			Reserved = new byte[4];
+		}
 	};
 
     // ------------------------.
