@@ -207,6 +207,8 @@ Public Class Form1
                     ' CancelJob finds the queued job by this document name, so the two must stay
                     ' the same.
                     pdPrint.DocumentName = DOCUMENT_NAME
+                    ' Mono loses DocumentName on the way to the spooler: put it back into the job.
+                    AddHandler pdPrint.PrintPage, AddressOf RestoreDocumentName
 
                     ' Check 
                     If (Not pdPrint.PrinterSettings.IsValid) Then
@@ -324,6 +326,20 @@ Public Class Form1
     '****************************************************************************
     ' END Print Code: Print Event
     '****************************************************************************
+
+    ' Under Mono the spooler takes a job's name from PrintingServicesUnix's doc_info, where
+    ' StartDoc leaves it empty.
+    Private Sub RestoreDocumentName(ByVal sender As Object, ByVal e As PrintPageEventArgs)
+        Dim services As Type = GetType(PrintDocument).Assembly.GetType("System.Drawing.Printing.PrintingServicesUnix")
+        If services Is Nothing Then Exit Sub
+        Dim docs As Hashtable = services.GetField("doc_info", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        For Each key As Object In New ArrayList(docs.Keys)
+            ' The entries are structures: change a copy and put it back.
+            Dim doc As ValueType = docs(key)
+            doc.GetType().GetField("title").SetValue(doc, DOCUMENT_NAME)
+            docs(key) = doc
+        Next
+    End Sub
 
     '****************************************************************************
     ' BEGIN Print Code: Check Notice Data
