@@ -70,13 +70,13 @@ typedef struct {
 /* An open communication channel, and its alert watch. */
 typedef struct {
     int open;
-    void *window;
+    void *window, *domain;
     volatile int watching;
     pthread_t watcher;
 } channel_t;
 
 /* The Mono embedding API, exported by the mono program that loads this library. */
-extern void *mono_get_root_domain(void);
+extern void *mono_domain_get(void);
 extern void *mono_thread_attach(void *domain);
 extern void mono_thread_detach(void *thread);
 extern void *mono_image_loaded(const char *name);
@@ -148,9 +148,12 @@ static channel_t *channel_of(void *handle)
     return index >= 0 && index < MAX_HANDLES && channels[index].open ? &channels[index] : NULL;
 }
 
-/* Posts the alert message to the window, through Windows Forms' own message queue. */
-static void post_alert(void *window)
+/* Posts the alert message to the window, through Windows Forms' own message queue. The thread is
+ * known to Mono only while it posts, so that it never holds up Mono's garbage collector. */
+static void post_alert(channel_t *channel)
 {
+    void *thread = mono_thread_attach(channel->domain);
+    void *window = channel->window;
     void *klass = mono_class_from_name(mono_image_loaded("System.Windows.Forms"), "System.Windows.Forms", "XplatUI");
     void *method = klass ? mono_class_get_method_from_name(klass, "PostMessage", 4) : NULL;
     int32_t message = ALERT_MESSAGE;
@@ -158,13 +161,13 @@ static void post_alert(void *window)
     void *args[] = { &window, &message, &no_param, &no_param };
     if (method)
         mono_runtime_invoke(method, NULL, args, &exception);
+    mono_thread_detach(thread);
 }
 
 /* Watches the printer file; each time the alert code turns non-zero, the window is told. */
 static void *watch_alerts(void *arg)
 {
     channel_t *channel = arg;
-    void *thread = mono_thread_attach(mono_get_root_domain());
     printer_t p;
     int last = read_printer(&p) ? p.alert : 0;
     while (channel->watching) {
@@ -172,10 +175,9 @@ static void *watch_alerts(void *arg)
         if (!read_printer(&p))
             continue;
         if (p.alert && !last)
-            post_alert(channel->window);
+            post_alert(channel);
         last = p.alert;
     }
-    mono_thread_detach(thread);
     return NULL;
 }
 
@@ -387,6 +389,7 @@ int ENSSetNotification(void *handle, int type, int command, int *condition, int 
         return ERR_PARAMETER;
     stop_watch(channel);
     channel->window = window;
+    channel->domain = mono_domain_get(); /* the caller's application domain holds its windows */
     channel->watching = 1;
     if (pthread_create(&channel->watcher, NULL, watch_alerts, channel)) {
         channel->watching = 0;
