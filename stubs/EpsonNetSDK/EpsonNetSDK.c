@@ -148,10 +148,12 @@ static channel_t *channel_of(void *handle)
     return index >= 0 && index < MAX_HANDLES && channels[index].open ? &channels[index] : NULL;
 }
 
-/* Posts the alert message to the window, through Windows Forms' own message queue. The thread is
- * known to Mono only while it posts, so that it never holds up Mono's garbage collector. */
-static void post_alert(channel_t *channel)
+/* Posts the alert message to the window, through Windows Forms' own message queue. It runs on a
+ * thread of its own that ends after posting: Mono keeps a thread that it has known until the
+ * thread ends, and a known thread asleep in the watch would hold up its garbage collector. */
+static void *post_alert(void *arg)
 {
+    channel_t *channel = arg;
     void *thread = mono_thread_attach(channel->domain);
     void *window = channel->window;
     void *klass = mono_class_from_name(mono_image_loaded("System.Windows.Forms"), "System.Windows.Forms", "XplatUI");
@@ -162,6 +164,7 @@ static void post_alert(channel_t *channel)
     if (method)
         mono_runtime_invoke(method, NULL, args, &exception);
     mono_thread_detach(thread);
+    return NULL;
 }
 
 /* Watches the printer file; each time the alert code turns non-zero, the window is told. */
@@ -174,8 +177,11 @@ static void *watch_alerts(void *arg)
         usleep(100000);
         if (!read_printer(&p))
             continue;
-        if (p.alert && !last)
-            post_alert(channel);
+        if (p.alert && !last) {
+            pthread_t poster;
+            if (!pthread_create(&poster, NULL, post_alert, channel))
+                pthread_join(poster, NULL);
+        }
         last = p.alert;
     }
     return NULL;
@@ -344,11 +350,12 @@ int ENSGetInformation(void *handle, const char *command, const void *parameter, 
         return ERR_COMMUNICATION;
     if (!strcmp(command, "STATUS") || !strcmp(command, "PRN_STATUS")) {
         unsigned char *status = buffer;
+        int is_status = !strcmp(command, "STATUS");
         /* PRN_STATUS takes the buffer's size from the STATUSHEADER at its start. */
-        int size = buffer ? *(int *)buffer : 0;
-        if (!strcmp(command, "STATUS") && (!parameter || strcmp(parameter, "STRUCTURE=INKSIDMSTATUS_02")))
+        int size = is_status ? *length : buffer ? *(int *)buffer : 0;
+        if (is_status && (!parameter || strcmp(parameter, "STRUCTURE=INKSIDMSTATUS_02")))
             return ERR_PARAMETER;
-        if (!buffer_fits(buffer, !strcmp(command, "STATUS") ? length : &size, INKSIDMSTATUS_02_SIZE)) {
+        if (!buffer || size < INKSIDMSTATUS_02_SIZE) {
             *length = INKSIDMSTATUS_02_SIZE;
             return ERR_BUFFERSIZE;
         }
