@@ -142,10 +142,27 @@ static int buffer_fits(void *buffer, int *length, int needed)
     return 0;
 }
 
-static channel_t *channel_of(void *handle)
+/* The open channel of a printer handle: 0 with it in *channel, or the error to answer. */
+static int use_channel(void *handle, channel_t **channel)
 {
     intptr_t index = (intptr_t)handle - 1;
-    return index >= 0 && index < MAX_HANDLES && channels[index].open ? &channels[index] : NULL;
+    if (!initialized)
+        return ERR_INITIALIZE;
+    if (index < 0 || index >= MAX_HANDLES || !channels[index].open)
+        return ERR_HANDLE;
+    *channel = &channels[index];
+    return ERR_BASE;
+}
+
+/* The search of a discovery handle: 0 with its slot in *found, or the error to answer. */
+static int use_discovery(int handle, char ***found)
+{
+    if (!initialized)
+        return ERR_INITIALIZE;
+    if (handle < 1 || handle > MAX_HANDLES || !discoveries[handle - 1])
+        return ERR_INVALIDHANDLE;
+    *found = &discoveries[handle - 1];
+    return ERR_BASE;
 }
 
 /* Posts the alert message to the window, through Windows Forms' own message queue. It runs on a
@@ -237,28 +254,28 @@ int ENSStartDiscovery(const char *protocol, const char *key, int type, int optio
 
 int ENSGetDiscoveryResult(int handle, unsigned timeout, unsigned *device_type, unsigned char *result)
 {
-    if (!initialized)
-        return ERR_INITIALIZE;
-    if (handle < 1 || handle > MAX_HANDLES || !discoveries[handle - 1])
-        return ERR_INVALIDHANDLE;
-    if (!discoveries[handle - 1][0])
+    char **found;
+    int error = use_discovery(handle, &found);
+    if (error != ERR_BASE)
+        return error;
+    if (!(*found)[0])
         return ERR_TIMEOUT;
     if (!result)
         return ERR_PARAMETER;
     if (device_type)
         *device_type = TYPE_PRINTER;
-    memcpy(result, discoveries[handle - 1], strlen(discoveries[handle - 1]));
+    memcpy(result, *found, strlen(*found));
     return ERR_BASE;
 }
 
 int ENSTerminateDiscovery(int handle)
 {
-    if (!initialized)
-        return ERR_INITIALIZE;
-    if (handle < 1 || handle > MAX_HANDLES || !discoveries[handle - 1])
-        return ERR_INVALIDHANDLE;
-    free(discoveries[handle - 1]);
-    discoveries[handle - 1] = NULL;
+    char **found;
+    int error = use_discovery(handle, &found);
+    if (error != ERR_BASE)
+        return error;
+    free(*found);
+    *found = NULL;
     return ERR_BASE;
 }
 
@@ -308,11 +325,10 @@ int ENSOpenCommunication(int path_type, const char *path, void *id, void **handl
 
 int ENSCloseCommunication(void *handle)
 {
-    channel_t *channel = channel_of(handle);
-    if (!initialized)
-        return ERR_INITIALIZE;
-    if (!channel)
-        return ERR_HANDLE;
+    channel_t *channel;
+    int error = use_channel(handle, &channel);
+    if (error != ERR_BASE)
+        return error;
     stop_watch(channel);
     channel->open = 0;
     return ERR_BASE;
@@ -340,10 +356,10 @@ static int job_state(int id)
 int ENSGetInformation(void *handle, const char *command, const void *parameter, void *buffer, int *length)
 {
     printer_t p;
-    if (!initialized)
-        return ERR_INITIALIZE;
-    if (!channel_of(handle))
-        return ERR_HANDLE;
+    channel_t *channel;
+    int error = use_channel(handle, &channel);
+    if (error != ERR_BASE)
+        return error;
     if (!command)
         return ERR_PARAMETER;
     if (!read_printer(&p))
@@ -381,11 +397,10 @@ int ENSGetInformation(void *handle, const char *command, const void *parameter, 
 
 int ENSSetNotification(void *handle, int type, int command, int *condition, int method, void *window)
 {
-    channel_t *channel = channel_of(handle);
-    if (!initialized)
-        return ERR_INITIALIZE;
-    if (!channel)
-        return ERR_HANDLE;
+    channel_t *channel;
+    int error = use_channel(handle, &channel);
+    if (error != ERR_BASE)
+        return error;
     if (type != NTCTYPE_PRINTERALERT)
         return ERR_NOTSUPPORT;
     if (command == NTCCMD_END) {
@@ -409,10 +424,10 @@ int ENSGetNoticeData(void *handle, int type, void *buffer, int *length, int vers
 {
     printer_t p;
     PRNALERTNOTICEDATA01 *notice = buffer;
-    if (!initialized)
-        return ERR_INITIALIZE;
-    if (!channel_of(handle))
-        return ERR_HANDLE;
+    channel_t *channel;
+    int error = use_channel(handle, &channel);
+    if (error != ERR_BASE)
+        return error;
     if (type != NTCTYPE_PRINTERALERT)
         return ERR_NOTSUPPORT;
     if (!read_printer(&p))
