@@ -371,6 +371,8 @@ int ENSGetInformation(void *handle, const char *command, const void *parameter, 
         int size = is_status ? *length : buffer ? *(int *)buffer : 0;
         if (is_status && (!parameter || strcmp(parameter, "STRUCTURE=INKSIDMSTATUS_02")))
             return ERR_PARAMETER;
+        if (p.status < 0) /* a printer that has gone quiet since it was opened */
+            return ERR_COMMUNICATION;
         if (!buffer || size < INKSIDMSTATUS_02_SIZE) {
             *length = INKSIDMSTATUS_02_SIZE;
             return ERR_BUFFERSIZE;
