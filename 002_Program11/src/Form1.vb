@@ -174,6 +174,12 @@ Public Class Form1
         sizey = CInt(9 * fontDescription.GetHeight(e.Graphics) + 370)
         e.Graphics.DrawString("{AEPSON TM-C3400", fontPrint, Brushes.Black, 20, sizey)
 
+        'release the fonts
+        fontHead.Dispose()
+        fontBody.Dispose()
+        fontDescription.Dispose()
+        fontPrint.Dispose()
+
         'there is no more page
         e.HasMorePages = False
     End Sub
@@ -236,19 +242,18 @@ Public Class Form1
     'Remove a finished job when it successfully printed.
     Private Sub DeleteJob()
         Try
-            Dim myPS As New PrintServer
-            Dim pq As PrintQueue = myPS.GetPrintQueue(PRINTER_NAME)
-
-            If pq.NumberOfJobs > 0 Then
-                For Each jobInfo As PrintSystemJobInfo In pq.GetPrintJobInfoCollection
-                    If jobInfo.JobIdentifier = iJobID Then
-                        ' Cancelling a job that has already printed removes it from the queue.
-                        ' Only the first job with the matching ID is cancelled.
-                        jobInfo.Cancel()
-                        Exit For
-                    End If
-                Next
-            End If
+            Using myPS As New PrintServer, pq As PrintQueue = myPS.GetPrintQueue(PRINTER_NAME)
+                If pq.NumberOfJobs > 0 Then
+                    For Each jobInfo As PrintSystemJobInfo In pq.GetPrintJobInfoCollection
+                        If jobInfo.JobIdentifier = iJobID Then
+                            ' Cancelling a job that has already printed removes it from the queue.
+                            ' Only the first job with the matching ID is cancelled.
+                            jobInfo.Cancel()
+                            Exit For
+                        End If
+                    Next
+                End If
+            End Using
         Catch ex As Exception
             ' Ends the polling on the next tick, the same as a finished job.
             bFinishfg = True
@@ -363,6 +368,7 @@ Public Class Form1
             Marshal.FreeHGlobal(pStringData)
             If (iErrorCode <> 0) Then
                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
+                Marshal.FreeCoTaskMem(pStruBaseStatusInfo)
                 Return -2
             Else
 
@@ -482,30 +488,31 @@ Public Class Form1
     Private Sub CheckSpoolJob()
         Try
             ' Check whether the document is spooled or not
-            Dim myPS As New PrintServer
-            Dim pq As PrintQueue = myPS.GetPrintQueue(PRINTER_NAME)
-            If pq.NumberOfJobs > 0 Then
+            Using myPS As New PrintServer, pq As PrintQueue = myPS.GetPrintQueue(PRINTER_NAME)
+                If pq.NumberOfJobs > 0 Then
 
-                'Stored the jobID in global variable
-                If bExistfg = False Then
-                    Dim jobInfo As PrintSystemJobInfo
-                    Dim jiColl As New List(Of PrintSystemJobInfo)
+                    'Stored the jobID in global variable
+                    If bExistfg = False Then
+                        Dim jobInfo As PrintSystemJobInfo
+                        Dim jiColl As New List(Of PrintSystemJobInfo)
 
-                    For Each jobInfo In pq.GetPrintJobInfoCollection
-                        jiColl.Add(jobInfo)
-                    Next
-                    ' The last job listed in the queue is taken as this print's job.
-                    iJobID = jiColl(jiColl.Count - 1).JobIdentifier
+                        For Each jobInfo In pq.GetPrintJobInfoCollection
+                            jiColl.Add(jobInfo)
+                        Next
+                        ' The last job listed in the queue is taken as this print's job.
+                        iJobID = jiColl(jiColl.Count - 1).JobIdentifier
+                        bExistfg = True
+                    End If
+
+                    'Only handle the job that has already created the document and stored in printing queue.
+                    Dim pJobInfo As PrintSystemJobInfo = pq.GetJob(iJobID)
+                    ' Once the job carries any of these status flags, the document has been fully
+                    ' spooled and JobStatus_Check can start querying its state.
+                    If (pJobInfo.JobStatus And (PrintJobStatus.Completed Or PrintJobStatus.Printed Or PrintJobStatus.Deleted Or PrintJobStatus.Deleting Or PrintJobStatus.Retained)) <> 0 Then
+                        bSpoolCmp = True
+                    End If
                 End If
-
-                'Only handle the job that has already created the document and stored in printing queue.
-                Dim pJobInfo As PrintSystemJobInfo = pq.GetJob(iJobID)
-                ' Once the job reaches any of these states, the document has been fully spooled
-                ' and JobStatus_Check can start querying its state.
-                If pJobInfo.JobStatus = PrintJobStatus.Completed Or pJobInfo.JobStatus = PrintJobStatus.Printed Or pJobInfo.JobStatus = PrintJobStatus.Deleted Or pJobInfo.JobStatus = PrintJobStatus.Deleting Or pJobInfo.JobStatus = PrintJobStatus.Retained Then
-                    bSpoolCmp = True
-                End If
-            End If
+            End Using
         Catch ex As Exception
             bFinishfg = True
             MsgBox(ex.Message)

@@ -2,6 +2,7 @@
 ' members that 002_Program11 calls.
 Namespace System.Printing
 
+    <Flags>
     Public Enum PrintJobStatus
         None = 0
         Paused = 1
@@ -15,15 +16,21 @@ Namespace System.Printing
     End Enum
 
     Public Class PrintServer
+        Implements IDisposable
 
         Public Function GetPrintQueue(ByVal name As String) As PrintQueue
             Return New PrintQueue(name)
         End Function
 
+        ''' <summary>Holds no spooler handle: each call to CUPS frees what it gets.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+
     End Class
 
     ''' <summary>A queue's jobs, oldest first, finished ones too until they are removed.</summary>
     Public Class PrintQueue
+        Implements IDisposable
 
         Private ReadOnly name As String
 
@@ -48,6 +55,10 @@ Namespace System.Printing
             End If
             Return New PrintSystemJobInfo(job)
         End Function
+
+        ''' <summary>Holds no spooler handle, as PrintServer.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
     End Class
 
@@ -74,10 +85,11 @@ Namespace System.Printing
                         Return PrintJobStatus.Paused
                     Case JOB_PROCESSING
                         Return PrintJobStatus.Printing
+                    ' CUPS keeps a finished job listed until it is removed: it is retained.
                     Case JOB_CANCELED, JOB_ABORTED
-                        Return PrintJobStatus.Deleted
+                        Return PrintJobStatus.Deleted Or PrintJobStatus.Retained
                     Case JOB_COMPLETED
-                        Return PrintJobStatus.Completed
+                        Return PrintJobStatus.Completed Or PrintJobStatus.Retained
                     Case Else
                         Return PrintJobStatus.Error
                 End Select

@@ -48,6 +48,24 @@ Public Class Program11Tests
     End Sub
 
     <Fact>
+    Public Sub DocumentQueuedAfterThePrintIsNotTakenForIt()
+        OnUiThread(Sub()
+                       Open()
+                       QueuePrints(False)
+                       Dim id As Integer = Print()
+                       Idle(1500)
+                       Process.Start("lp", "-d """ & QUEUE & """ /etc/os-release").WaitForExit()
+                       Dim other As Integer = JobsAfter(id).Single().Id
+                       QueuePrints(True)
+                       WaitFor(Function() StateOf(id) = 0)
+                       Idle(500)
+                       Assert.Equal({"Printing Completed."}, boxes.Take())
+                       Assert.Equal(0, StateOf(id))
+                       Assert.Equal(JOB_COMPLETED, StateOf(other))
+                   End Sub)
+    End Sub
+
+    <Fact>
     Public Sub JobCancelledBeforeItPrintedIsReportedCancelled()
         OnUiThread(Sub()
                        Open()
