@@ -19,6 +19,7 @@ Public Class Form1
     Private Sub cmdPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrint.Click
         Dim DeviceID As New EpsonNetSDK.DEVICEID01
         Dim hDVID As IntPtr
+        Dim hStatus As IntPtr
         Dim sizeofDVID As Integer
         Dim hPrinter As IntPtr = IntPtr.Zero
         Dim rc As Integer               '!< Return code.
@@ -88,7 +89,7 @@ Public Class Form1
                         '###################################################################
                         '# Allocate memory according to the required buffer size.
                         '#
-                        Dim hStatus As IntPtr : hStatus = Marshal.AllocCoTaskMem(sizeofStatus)
+                        hStatus = Marshal.AllocCoTaskMem(sizeofStatus)
                         ' This second call fills hStatus, which was allocated from the size the
                         ' first call reported.
                         rc = EpsonNetSDK.ENSGetInformation(hPrinter, INFO_COMMAND, "STRUCTURE=INKSIDMSTATUS_02", hStatus, sizeofStatus)
@@ -152,19 +153,21 @@ Public Class Form1
                                 End If
                             End If
                         End If
-                        ' hStatus is freed whether or not the second call succeeded.
-                        Marshal.FreeCoTaskMem(hStatus)
+                    Else
+                        MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                     End If
                 End If
             End If
-            ' hDVID is kept until every step that uses it has finished.
-            Marshal.FreeCoTaskMem(hDVID)
 
         Catch e2 As Exception
             ' Finally still runs after this, so communication is closed and the SDK is released.
             MsgBox(e2.Message)
 
         Finally
+            ' hStatus is freed whether or not the second call succeeded, and on an exception too.
+            Marshal.FreeCoTaskMem(hStatus)
+            ' hDVID is kept until every step that uses it has finished.
+            Marshal.FreeCoTaskMem(hDVID)
             ' Close before release, the reverse of the order they were opened.
             If fOpened Then
                 rc = EpsonNetSDK.ENSCloseCommunication(hPrinter)
@@ -226,6 +229,12 @@ Public Class Form1
         ' the bottom of the image.
         imgYpos = 9 * fntArial_9.GetHeight(e.Graphics) + 370
         e.Graphics.DrawString("{AEPSON TM-C3400", fntCourier, Brushes.Black, 20, imgYpos)
+
+        ' Release the fonts.
+        fntArial_20_U.Dispose()
+        fntArial_12.Dispose()
+        fntArial_9.Dispose()
+        fntCourier.Dispose()
 
         ' Indicate that there are no more pages of print data if there is only one page.
         e.HasMorePages = False

@@ -39,9 +39,11 @@ Public Class Program04Tests
                    End Sub)
     End Sub
 
-    <Fact>
-    Public Sub NoAnswerSaysSoAndReleasesTheSdk()
-        SetPrinter(answers:=False)
+    <Theory>
+    <InlineData(False, 1)>
+    <InlineData(True, -1)>
+    Public Sub NoAnswerSaysSoAndReleasesTheSdk(ByVal answersItsName As Boolean, ByVal status As Integer)
+        SetPrinter(status:=status, answers:=answersItsName)
         OnUiThread(Sub()
                        Open()
                        Assert.Equal(0, Print())
