@@ -65,6 +65,8 @@ Public Class Form1
                     result = ENSGetDiscoveryResult(pHandle, TIMEOUT, 1, btBuf)
                     If result <> 0 Then
                         MsgBox("Failed to get discovery results.", MsgBoxStyle.Exclamation, "Error")
+                        ' Terminate discovery.
+                        result = ENSTerminateDiscovery(pHandle)
                     Else
                         ResultData = System.Text.Encoding.ASCII.GetChars(btBuf)
                         ' Only the first entry of the ';'-separated discovery result is used as
@@ -162,6 +164,8 @@ Public Class Form1
             If result <> 0 Then
                 ' Display error if required.
                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
+                ' Release unmanaged memory.
+                System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pOutBuff)
             Else
                 ' Convert memory pointer into class structure.
                 Dim intfInkSIDMStatus As INKSIDMSTATUS_02 = System.Runtime.InteropServices.Marshal.PtrToStructure(pOutBuff, GetType(INKSIDMSTATUS_02))
@@ -318,6 +322,12 @@ Public Class Form1
                               fntLogo, _
                               Brushes.Black, _
                               20, intYPos)
+
+        ' Release fonts.
+        fntHeading.Dispose()
+        fntBody.Dispose()
+        fntFeatures.Dispose()
+        fntLogo.Dispose()
 
         ' No more pages.
         e.HasMorePages = False
@@ -552,6 +562,8 @@ Public Class Form1
             If result <> 0 Then
                 ' Display error if required.
                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
+                ' Release unmanaged memory.
+                System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pOutBuff)
                 Exit Sub
             End If
 
