@@ -62,8 +62,7 @@ namespace Program06
                 // oHandle keeps a copy of the handle, but nothing else reads it.
                 oHandle = PrnHandle;
 
-                // ret is stored and never checked, so the record below is read whether or not the
-                // call succeeded.
+                // The record below is read only when the call succeeded.
                 ret = EpsonNetSDK.ENSGetInformation(
                                                     PrnHandle,
                                                 "PRN_STATUS",
@@ -72,7 +71,8 @@ namespace Program06
                                                 out DataLen);
                 // Copies the raw bytes into a managed struct; the arrays inside it become new
                 // managed arrays.
-                PrnStatus = (EpsonNetSDK.INKSIDMSTATUS_02)System.Runtime.InteropServices.Marshal.PtrToStructure(StatusBuff, typeof(EpsonNetSDK.INKSIDMSTATUS_02));
+                if (ret == EpsonNetSDK.ERR_BASE)
+                    PrnStatus = (EpsonNetSDK.INKSIDMSTATUS_02)System.Runtime.InteropServices.Marshal.PtrToStructure(StatusBuff, typeof(EpsonNetSDK.INKSIDMSTATUS_02));
                 // Must come after PtrToStructure and before the channel closes; freeing earlier
                 // would leave the copy reading released memory.
                 System.Runtime.InteropServices.Marshal.FreeCoTaskMem(StatusBuff);
