@@ -31,7 +31,7 @@ Public Class Form1
             '# Initialize EpsonNetSDK.
             '###################################################################
             rc = EpsonNetSDK.ENSInitialize()
-            If rc <> EpsonNetSDK.S_OK Then
+            If rc <> EpsonNetSDK.ERR_BASE Then
                 MsgBox("Failed to initialize EpsonNetSDK.", MsgBoxStyle.Exclamation, "Error")
                 Exit Sub
             End If
@@ -57,7 +57,7 @@ Public Class Form1
                 hDVID = Marshal.AllocCoTaskMem(sizeofDVID)
                 rc = EpsonNetSDK.ENSGetDeviceID(1, PRINTER_NAME, hDVID, sizeofDVID, 1)
             End If
-            If rc <> EpsonNetSDK.ENS_SUCCESS Then
+            If rc <> EpsonNetSDK.ERR_BASE Then
                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
             Else
 
@@ -65,7 +65,7 @@ Public Class Form1
                 '# Open the specified printer for communicating.
                 '###################################################################
                 rc = EpsonNetSDK.ENSOpenCommunication(1, PRINTER_NAME, hDVID, hPrinter)
-                If rc <> EpsonNetSDK.ENS_SUCCESS Then
+                If rc <> EpsonNetSDK.ERR_BASE Then
                     MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                 Else
                     ' Set only after the open succeeds, so ENSCloseCommunication is never called
@@ -94,7 +94,7 @@ Public Class Form1
                         ' first call reported.
                         rc = EpsonNetSDK.ENSGetInformation(hPrinter, INFO_COMMAND, "STRUCTURE=INKSIDMSTATUS_02", hStatus, sizeofStatus)
 
-                        If rc <> EpsonNetSDK.ENS_SUCCESS Then
+                        If rc <> EpsonNetSDK.ERR_BASE Then
                             MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                         Else
 
@@ -171,13 +171,13 @@ Public Class Form1
             ' Close before release, the reverse of the order they were opened.
             If fOpened Then
                 rc = EpsonNetSDK.ENSCloseCommunication(hPrinter)
-                If rc <> EpsonNetSDK.ENS_SUCCESS Then
+                If rc <> EpsonNetSDK.ERR_BASE Then
                     MsgBox("Failed to close communication.", MsgBoxStyle.Exclamation, "Error")
                 End If
             End If
             If fInitialized Then
                 rc = EpsonNetSDK.ENSRelease()
-                If rc <> EpsonNetSDK.ENS_SUCCESS Then
+                If rc <> EpsonNetSDK.ERR_BASE Then
                     MsgBox("Failed to release EpsonNetSDK.", MsgBoxStyle.Exclamation, "Error")
                 End If
             End If

@@ -17,8 +17,6 @@ internal class EpsonNetSDK{
 	/// ERR_BASE rather than testing the sign.
 	/// </summary>
 	public const int ERR_BASE			= 0;				// normal end
-	public const int S_OK				= ERR_BASE;			// normal end
-	public const int ENS_SUCCESS		= ERR_BASE;			// normal end
 	public const int ERR_PARAMETER		= (-1);				// input parameter error
 	public const int ERR_INITIALIZE		= (-2);				// initialization failed
 	public const int ERR_NOTSUPPORT		= (-3);				// unsupported
