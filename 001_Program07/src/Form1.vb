@@ -49,21 +49,21 @@ Public Class Form1
         Try
             ' Initialize EpsonNetSdk.
             result = ENSInitialize()
-            If result <> 0 Then
+            If result <> ERR_BASE Then
                 MsgBox("Failed to initialize EpsonNetSDK.", MsgBoxStyle.Exclamation, "Error")
             Else
                 bInit = True
 
                 ' Start discovery.
                 Dim pHandle As Integer
-                pHandle = ENSStartDiscovery(PROTOCOLTYPE, DISCOVERYKEY, 1, 0, Nothing, pOutBuff)
+                pHandle = ENSStartDiscovery(PROTOCOLTYPE, DISCOVERYKEY, 1, OPT_NOCOMMAND, Nothing, pOutBuff)
                 If pHandle < 0 Then
                     MsgBox("Network discovery could not be started.", MsgBoxStyle.Exclamation, "Error")
                 Else
                     ' Get discovery results.
                     Dim btBuf(pOutBuff.ToInt32()) As Byte
                     result = ENSGetDiscoveryResult(pHandle, TIMEOUT, 1, btBuf)
-                    If result <> 0 Then
+                    If result <> ERR_BASE Then
                         MsgBox("Failed to get discovery results.", MsgBoxStyle.Exclamation, "Error")
                         ' Terminate discovery.
                         result = ENSTerminateDiscovery(pHandle)
@@ -81,23 +81,23 @@ Public Class Form1
                         pOutBuff = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(pLen)
 
                         ' Get device information.
-                        result = ENSGetDeviceID(0, "IP_" + pbuf(0), pOutBuff, pLen, 1)
-                        ' On -6 the call is retried once with a fresh buffer of pLen bytes,
-                        ' whatever pLen holds after the first call.
-                        If result = -6 Then
+                        result = ENSGetDeviceID(TYPE_PORT, "IP_" + pbuf(0), pOutBuff, pLen, 1)
+                        ' On ERR_BUFFERSIZE the call is retried once with a fresh buffer of pLen
+                        ' bytes, whatever pLen holds after the first call.
+                        If result = ERR_BUFFERSIZE Then
                             ' Reallocate memory.
                             System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pOutBuff)
                             pOutBuff = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(pLen)
 
-                            result = ENSGetDeviceID(0, "IP_" + pbuf(0), pOutBuff, pLen, 1)
+                            result = ENSGetDeviceID(TYPE_PORT, "IP_" + pbuf(0), pOutBuff, pLen, 1)
                         End If
 
-                        If result <> 0 Then
+                        If result <> ERR_BASE Then
                             MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                         Else
                             ' Open communication.
-                            result = ENSOpenCommunication(0, "IP_" + pbuf(0), pOutBuff, pPrnHandle)
-                            If result <> 0 Then
+                            result = ENSOpenCommunication(TYPE_PORT, "IP_" + pbuf(0), pOutBuff, pPrnHandle)
+                            If result <> ERR_BASE Then
                                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                             Else
                                 bOpen = True
@@ -150,7 +150,7 @@ Public Class Form1
             ' pLen is 0 and no buffer is given, so the first call is only expected to report the
             ' size it needs.
             result = ENSGetInformation(pPrnHandle, INFO_COMMAND, "STRUCTURE=INKSIDMSTATUS_02", Nothing, pLen)
-            If result = -6 Then
+            If result = ERR_BUFFERSIZE Then
                 ' Did not provide enough buffer space. Find out how much space
                 ' is required and set "PLen" to that value.
 
@@ -161,7 +161,7 @@ Public Class Form1
                 result = ENSGetInformation(pPrnHandle, INFO_COMMAND, "STRUCTURE=INKSIDMSTATUS_02", pOutBuff, pLen)
             End If
 
-            If result <> 0 Then
+            If result <> ERR_BASE Then
                 ' Display error if required.
                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                 ' Release unmanaged memory.
@@ -191,10 +191,10 @@ Public Class Form1
                 System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pOutBuff)
             End If
 
-            If result = 0 Then
+            If result = ERR_BASE Then
                 ' Set notifications to POS printer.
-                result = ENSSetNotification(pPrnHandle, 1, 0, 1, 0, Form2.Handle)
-                If result <> 0 Then
+                result = ENSSetNotification(pPrnHandle, NTCTYPE_PRINTERALERT, NTCCMD_START, 1, NTCMETHOD_WINMSG, Form2.Handle)
+                If result <> ERR_BASE Then
                     MsgBox("Failed to set notification handle.", MsgBoxStyle.Exclamation, "Error")
                 Else
                     bNotificationSet = True
@@ -376,9 +376,9 @@ Public Class Form1
             pDataLen = System.Runtime.InteropServices.Marshal.SizeOf(sResult)
             pOutBuff = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(pDataLen)
             Dim result As Integer
-            result = ENSGetNoticeData(pPrnHandle, 1, pOutBuff, pDataLen, 1)
+            result = ENSGetNoticeData(pPrnHandle, NTCTYPE_PRINTERALERT, pOutBuff, pDataLen, 1)
 
-            If result <> 0 Then
+            If result <> ERR_BASE Then
                 MsgBox("Error getting notice data.", MsgBoxStyle.Exclamation, "Error")
             Else
                 ' Convert memory pointer into class structure.
@@ -387,13 +387,13 @@ Public Class Form1
                 Select Case sResult.AlertCode
                     ' Only a cover-open alert cancels the queued job. The other alerts only show a
                     ' message.
-                    Case 3
+                    Case ALCD_COVEROPEN
                         MsgBox("Cover is open.", MsgBoxStyle.Exclamation, "Error")
                         ' Cancel the Print Job
                         CancelJob()
-                    Case 808
+                    Case ALCD_INPUTMEDIASUPPYEMPTY
                         MsgBox("Paper out.", MsgBoxStyle.Exclamation, "Error")
-                    Case 1
+                    Case ALCD_OTHER
                         MsgBox("Cutting error or other errors", MsgBoxStyle.Exclamation, "Error")
                     Case Else
                         MsgBox("Other error.", MsgBoxStyle.Exclamation, "Error")
@@ -406,8 +406,8 @@ Public Class Form1
             tmrTimer.Stop()
 
             ' End notifications to POS printer.
-            result = ENSSetNotification(pPrnHandle, 1, 1, 0, 0, Nothing)
-            If result <> 0 Then
+            result = ENSSetNotification(pPrnHandle, NTCTYPE_PRINTERALERT, NTCCMD_END, 0, NTCMETHOD_WINMSG, Nothing)
+            If result <> ERR_BASE Then
                 MsgBox("Failed to end notification.", MsgBoxStyle.Exclamation, "Error")
             Else
                 ' Form1_Closing checks this flag to decide whether notifications still need
@@ -498,15 +498,15 @@ Public Class Form1
             ' ENS_EVENT_END should be executed before ENSCloseCommunication.
             If bNotificationSet Then
                 result = ENSSetNotification(pPrnHandle, _
-                                            1, _
-                                            1, 0, _
-                                            0, Nothing)
+                                            NTCTYPE_PRINTERALERT, _
+                                            NTCCMD_END, 0, _
+                                            NTCMETHOD_WINMSG, Nothing)
             End If
 
             ' Close communication.
             If bOpen Then
                 result = ENSCloseCommunication(pPrnHandle)
-                If result <> 0 Then
+                If result <> ERR_BASE Then
                     MsgBox("Failed to close communication.", MsgBoxStyle.Exclamation, "Error")
                 End If
             End If
@@ -516,7 +516,7 @@ Public Class Form1
                 ' ENSRelease runs last, after the handle from ENSOpenCommunication has been
                 ' closed.
                 result = ENSRelease()
-                If result <> 0 Then
+                If result <> ERR_BASE Then
                     MsgBox("Failed to release EpsonNetSDK.", MsgBoxStyle.Exclamation, "Error")
                 End If
             End If
@@ -548,7 +548,7 @@ Public Class Form1
             pLen = 0
             result = ENSGetInformation(pPrnHandle, INFO_COMMAND, "STRUCTURE=INKSIDMSTATUS_02", Nothing, pLen)
 
-            If result = -6 Then
+            If result = ERR_BUFFERSIZE Then
                 ' Did not provide enough buffer space. Find out how much space
                 ' is required and set "PLen" to that value.
 
@@ -559,7 +559,7 @@ Public Class Form1
                 result = ENSGetInformation(pPrnHandle, INFO_COMMAND, "STRUCTURE=INKSIDMSTATUS_02", pOutBuff, pLen)
             End If
 
-            If result <> 0 Then
+            If result <> ERR_BASE Then
                 ' Display error if required.
                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                 ' Release unmanaged memory.
@@ -597,10 +597,10 @@ Public Class Form1
 
                 ' End notifications to POS printer.
                 result = ENSSetNotification(pPrnHandle, _
-                                            1, _
-                                            1, 0, _
-                                            0, Nothing)
-                If result <> 0 Then
+                                            NTCTYPE_PRINTERALERT, _
+                                            NTCCMD_END, 0, _
+                                            NTCMETHOD_WINMSG, Nothing)
+                If result <> ERR_BASE Then
                     MsgBox("Failed to end notification.", MsgBoxStyle.Exclamation, "Error")
                 Else
                     bNotificationSet = False

@@ -40,7 +40,7 @@ Public Class Form1
         Try
             ' Initialize the EpsonNetSDK.
             iErrorCode = EpsonNetSDK.ENSInitialize()
-            If (iErrorCode <> 0) Then
+            If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                 MsgBox("Failed to initialize EpsonNetSDK.", MsgBoxStyle.Exclamation, "Error")
                 Exit Try
             End If
@@ -48,20 +48,20 @@ Public Class Form1
             ' Retrieve the device information.
             iSize = Marshal.SizeOf(struBaseDeviceId)
             pBaseDeviceId = Marshal.AllocCoTaskMem(iSize)
-            ' On -6 the device ID buffer is freed, allocated again with the same size and the call
-            ' repeated.
-            iErrorCode = EpsonNetSDK.ENSGetDeviceID(1, PRINTER_NAME, pBaseDeviceId, iSize, 1)
-            If (iErrorCode = -6) Then
+            ' On ERR_BUFFERSIZE the device ID buffer is freed, allocated again with the same size and
+            ' the call repeated.
+            iErrorCode = EpsonNetSDK.ENSGetDeviceID(EpsonNetSDK.TYPE_PRINTER, PRINTER_NAME, pBaseDeviceId, iSize, 1)
+            If (iErrorCode = EpsonNetSDK.ERR_BUFFERSIZE) Then
                 Marshal.FreeCoTaskMem(pBaseDeviceId)
                 pBaseDeviceId = Marshal.AllocCoTaskMem(iSize)
-                iErrorCode = EpsonNetSDK.ENSGetDeviceID(1, PRINTER_NAME, pBaseDeviceId, iSize, 1)
+                iErrorCode = EpsonNetSDK.ENSGetDeviceID(EpsonNetSDK.TYPE_PRINTER, PRINTER_NAME, pBaseDeviceId, iSize, 1)
             End If
-            If (iErrorCode <> 0) Then
+            If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
             Else
                 ' Open communication with a printer.
-                iErrorCode = EpsonNetSDK.ENSOpenCommunication(1, PRINTER_NAME, pBaseDeviceId, pPrnHandle)
-                If (iErrorCode <> 0) Then
+                iErrorCode = EpsonNetSDK.ENSOpenCommunication(EpsonNetSDK.TYPE_PRINTER, PRINTER_NAME, pBaseDeviceId, pPrnHandle)
+                If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                     MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                 Else
                     bOpen = True
@@ -95,13 +95,13 @@ Public Class Form1
         Try
             ' Check the printer.
             iErrorCode = Printer_Check()
-            If (iErrorCode <> 0) Then
+            If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                 Exit Try
             End If
 
             ' Set the notification handle.
-            iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, 1, 0, 1, 0, Form2.Handle)
-            If (iErrorCode <> 0) Then
+            iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_START, 1, EpsonNetSDK.NTCMETHOD_WINMSG, Form2.Handle)
+            If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                 MsgBox("Failed to set notification handle.", MsgBoxStyle.Exclamation, "Error")
                 Exit Try
             End If
@@ -199,8 +199,8 @@ Public Class Form1
                 ' Retrieve the alert information.
                 iSize = Marshal.SizeOf(struAlertNoticeData)
                 pAlertNoticeData = Marshal.AllocCoTaskMem(iSize)
-                iErrorCode = EpsonNetSDK.ENSGetNoticeData(pPrnHandle, 1, pAlertNoticeData, iSize, 1)
-                If (iErrorCode <> 0) Then
+                iErrorCode = EpsonNetSDK.ENSGetNoticeData(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, pAlertNoticeData, iSize, 1)
+                If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                     MsgBox("Error getting notice data.", MsgBoxStyle.Exclamation, "Error")
                 Else
 
@@ -209,11 +209,11 @@ Public Class Form1
                     ' These AlertCode values come from PRNALERTNOTICEDATA01. They are not the
                     ' PTR_ERR_ constants used for the status structure in Printer_Check.
                     Select Case struAlertNoticeData.AlertCode
-                        Case 3
+                        Case EpsonNetSDK.ALCD_COVEROPEN
                             MsgBox("Cover is open.", MsgBoxStyle.Exclamation, "Error")
-                        Case 808
+                        Case EpsonNetSDK.ALCD_INPUTMEDIASUPPYEMPTY
                             MsgBox("Paper out.", MsgBoxStyle.Exclamation, "Error")
-                        Case 1
+                        Case EpsonNetSDK.ALCD_OTHER
                             MsgBox("Cutting error or other errors", MsgBoxStyle.Exclamation, "Error")
                         Case Else
                             MsgBox("Other error.", MsgBoxStyle.Exclamation, "Error")
@@ -226,8 +226,8 @@ Public Class Form1
                 tmrTimer.Stop()
 
                 ' Set the notification handle.
-                iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, 1, 1, 0, 0, pReturnNotificationHandle)
-                If (iErrorCode <> 0) Then
+                iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_END, 0, EpsonNetSDK.NTCMETHOD_WINMSG, pReturnNotificationHandle)
+                If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                     MsgBox("Failed to end notification.", MsgBoxStyle.Exclamation, "Error")
                     Exit Try
                 End If
@@ -280,13 +280,13 @@ Public Class Form1
 
             ' Set the notification handle to null.
             If (bNotificationSet) Then
-                iErrorcode = EpsonNetSDK.ENSSetNotification(pPrnHandle, 1, 1, 0, 0, pReturnNotificationHandle)
+                iErrorcode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_END, 0, EpsonNetSDK.NTCMETHOD_WINMSG, pReturnNotificationHandle)
             End If
 
             ' Close the printer communication.
             If bOpen Then
                 iErrorcode = EpsonNetSDK.ENSCloseCommunication(pPrnHandle)
-                If (iErrorcode <> 0) Then
+                If (iErrorcode <> EpsonNetSDK.ERR_BASE) Then
                     MsgBox("Failed to close communication.", MsgBoxStyle.Exclamation, "Error")
                 End If
             End If
@@ -294,7 +294,7 @@ Public Class Form1
             ' Release EpsonNetSDK.
             If bInit Then
                 iErrorcode = EpsonNetSDK.ENSRelease()
-                If (iErrorcode <> 0) Then
+                If (iErrorcode <> EpsonNetSDK.ERR_BASE) Then
                     MsgBox("Failed to release EpsonNetSDK.", MsgBoxStyle.Exclamation, "Error")
                 End If
             End If
@@ -306,7 +306,7 @@ Public Class Form1
 
     'The timer's tick handler
     Private Sub tmrTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrTimer.Tick
-        Dim iErrorCode As Integer = 0
+        Dim iErrorCode As Integer = EpsonNetSDK.ERR_BASE
         Dim pReturnNotificationHandle As IntPtr
         Try
             'Check the information of the job in the print queue
@@ -320,13 +320,13 @@ Public Class Form1
             End If
             ' Polling stops when the printer reports an error or the job reaches a final state.
             ' Notification is then ended so no further alerts arrive.
-            If iErrorCode <> 0 Or bFinishfg = True Then
+            If iErrorCode <> EpsonNetSDK.ERR_BASE Or bFinishfg = True Then
                 ' Stop the timer.
                 tmrTimer.Stop()
                 ' Set the notification handle.
                 If bNotificationSet Then
-                    iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, 1, 1, 0, 0, pReturnNotificationHandle)
-                    If (iErrorCode <> 0) Then
+                    iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_END, 0, EpsonNetSDK.NTCMETHOD_WINMSG, pReturnNotificationHandle)
+                    If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                         MsgBox("Failed to end notification.", MsgBoxStyle.Exclamation, "Error")
                         Exit Sub
                     End If
@@ -356,17 +356,17 @@ Public Class Form1
             pStringData = Marshal.StringToHGlobalAnsi(strData)
 
 
-            ' The first call passes no buffer and a size of 0. On -6 a buffer is allocated with
-            ' the size now in iSize, and the call is repeated.
+            ' The first call passes no buffer and a size of 0. On ERR_BUFFERSIZE a buffer is
+            ' allocated with the size now in iSize, and the call is repeated.
             iErrorCode = EpsonNetSDK.ENSGetInformation(pPrnHandle, INFO_COMMAND, pStringData, Data, iSize)
-            If iErrorCode = -6 Then
+            If iErrorCode = EpsonNetSDK.ERR_BUFFERSIZE Then
                 pStruBaseStatusInfo = Marshal.AllocCoTaskMem(iSize)
                 iErrorCode = EpsonNetSDK.ENSGetInformation(pPrnHandle, INFO_COMMAND, pStringData, pStruBaseStatusInfo, iSize)
             End If
             ' The request string is freed before the result is checked, so it is released on both
             ' paths.
             Marshal.FreeHGlobal(pStringData)
-            If (iErrorCode <> 0) Then
+            If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                 Marshal.FreeCoTaskMem(pStruBaseStatusInfo)
                 Return -2
@@ -449,7 +449,7 @@ Public Class Form1
                 'Get the job information with specified info command
                 iErrorCode = EpsonNetSDK.ENSGetInformation(pPrnHandle, INFO_COMMAND2, pOption, pInfo, iSize)
 
-                If iErrorCode <> 0 Then
+                If iErrorCode <> EpsonNetSDK.ERR_BASE Then
                     bFinishfg = True
                     MsgBox("Failed to get job information.", MsgBoxStyle.Exclamation, "Error")
 
@@ -462,16 +462,16 @@ Public Class Form1
 
                 ' aJobState(0) stays 0 when the query failed, so none of these branches runs.
                 ' bFinishfg was already set in that case.
-                If aJobState(0) = 2 Then
+                If aJobState(0) = EpsonNetSDK.JOBSTATE_COMPLETED Then
 
                     bFinishfg = True
                     'Remove finished job
                     DeleteJob()
                     MsgBox("Printing Completed.", MsgBoxStyle.Information, "Information")
-                ElseIf aJobState(0) = 3 Then
+                ElseIf aJobState(0) = EpsonNetSDK.JOBSTATE_CANCELED Then
                     bFinishfg = True
                     MsgBox("The job was cancelled.", MsgBoxStyle.Information, "Information")
-                ElseIf aJobState(0) = 99 Then
+                ElseIf aJobState(0) = EpsonNetSDK.JOBSTATE_UNKNOWN Then
                     bFinishfg = True
                     MsgBox("Job doesn't exist.", MsgBoxStyle.Exclamation, "Error")
                 End If

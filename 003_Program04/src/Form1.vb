@@ -46,16 +46,16 @@ Public Class Form1
             ' Buffer size comes from the DEVICEID01 structure, so the buffer matches what the SDK
             ' fills.
             hDVID = Marshal.AllocCoTaskMem(sizeofDVID)
-            rc = EpsonNetSDK.ENSGetDeviceID(1, PRINTER_NAME, hDVID, sizeofDVID, 1)
-            ' Only -6 earns a single retry with a new buffer. Any other failure goes straight to
-            ' the check below.
-            If rc = -6 Then
+            rc = EpsonNetSDK.ENSGetDeviceID(EpsonNetSDK.TYPE_PRINTER, PRINTER_NAME, hDVID, sizeofDVID, 1)
+            ' Only ERR_BUFFERSIZE earns a single retry with a new buffer. Any other failure goes
+            ' straight to the check below.
+            If rc = EpsonNetSDK.ERR_BUFFERSIZE Then
                 '###################################################################
                 '# Reallocate memory space if size is not enough.
                 '#
                 Marshal.FreeCoTaskMem(hDVID)
                 hDVID = Marshal.AllocCoTaskMem(sizeofDVID)
-                rc = EpsonNetSDK.ENSGetDeviceID(1, PRINTER_NAME, hDVID, sizeofDVID, 1)
+                rc = EpsonNetSDK.ENSGetDeviceID(EpsonNetSDK.TYPE_PRINTER, PRINTER_NAME, hDVID, sizeofDVID, 1)
             End If
             If rc <> EpsonNetSDK.ERR_BASE Then
                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
@@ -64,7 +64,7 @@ Public Class Form1
                 '###################################################################
                 '# Open the specified printer for communicating.
                 '###################################################################
-                rc = EpsonNetSDK.ENSOpenCommunication(1, PRINTER_NAME, hDVID, hPrinter)
+                rc = EpsonNetSDK.ENSOpenCommunication(EpsonNetSDK.TYPE_PRINTER, PRINTER_NAME, hDVID, hPrinter)
                 If rc <> EpsonNetSDK.ERR_BASE Then
                     MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                 Else
@@ -85,7 +85,7 @@ Public Class Form1
                     '###################################################################
                     '# Reallocate memory and retry to get information
                     '#
-                    If rc = -6 Then
+                    If rc = EpsonNetSDK.ERR_BUFFERSIZE Then
                         '###################################################################
                         '# Allocate memory according to the required buffer size.
                         '#
