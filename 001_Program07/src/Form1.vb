@@ -33,12 +33,12 @@ Public Class Form1
                            ByVal e As System.EventArgs) _
             Handles MyBase.Load
 
-        Dim pbuf()      As String
+        Dim addresses() As String
         Dim result      As Integer
         Dim pLen        As Integer
         Dim pOutBuff    As IntPtr
         Dim ResultData  As String
-        Dim diPtr       As New DEVICEID01
+        Dim deviceId    As New DEVICEID01
 
         ' Initial state.
         cmdPrint.Enabled = False
@@ -71,17 +71,17 @@ Public Class Form1
                         ResultData = System.Text.Encoding.ASCII.GetChars(btBuf)
                         ' Only the first entry of the ';'-separated discovery result is used as
                         ' the printer address. Other discovered devices are ignored.
-                        pbuf = ResultData.Split(";")
+                        addresses = ResultData.Split(";")
 
                         ' Terminate discovery.
                         result = ENSTerminateDiscovery(pHandle)
 
                         ' Allocate unmanaged memory block.
-                        pLen = System.Runtime.InteropServices.Marshal.SizeOf(diPtr)
+                        pLen = System.Runtime.InteropServices.Marshal.SizeOf(deviceId)
                         pOutBuff = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(pLen)
 
                         ' Get device information.
-                        result = ENSGetDeviceID(TYPE_PORT, "IP_" + pbuf(0), pOutBuff, pLen, 1)
+                        result = ENSGetDeviceID(TYPE_PORT, "IP_" + addresses(0), pOutBuff, pLen, 1)
                         ' On ERR_BUFFERSIZE the call is retried once with a fresh buffer of pLen
                         ' bytes, whatever pLen holds after the first call.
                         If result = ERR_BUFFERSIZE Then
@@ -89,14 +89,14 @@ Public Class Form1
                             System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pOutBuff)
                             pOutBuff = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(pLen)
 
-                            result = ENSGetDeviceID(TYPE_PORT, "IP_" + pbuf(0), pOutBuff, pLen, 1)
+                            result = ENSGetDeviceID(TYPE_PORT, "IP_" + addresses(0), pOutBuff, pLen, 1)
                         End If
 
                         If result <> ERR_BASE Then
                             MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                         Else
                             ' Open communication.
-                            result = ENSOpenCommunication(TYPE_PORT, "IP_" + pbuf(0), pOutBuff, pPrnHandle)
+                            result = ENSOpenCommunication(TYPE_PORT, "IP_" + addresses(0), pOutBuff, pPrnHandle)
                             If result <> ERR_BASE Then
                                 MsgBox("No response or other error.", MsgBoxStyle.Exclamation, "Error")
                             Else

@@ -7,7 +7,7 @@ Public Class Form1
     Const PRINTER_NAME As String = "EPSON TM-C3400"
     Const DOCUMENT_NAME As String = "Test Print"
     Const INFO_COMMAND As String = "STATUS"
-    Const INFO_COMMAND2 As String = "SPECIFIED_INFO"
+    Const SPECIFIED_INFO_COMMAND As String = "SPECIFIED_INFO"
     Const PTR_ERR_COVER_OPEN As Integer = &H2                  ' Alert Code (Cover open)
     Const PTR_ERR_PAPER_OUT As Integer = &H6                   ' Alert Code (Paper out)
     Const PTR_ERR_CUTTER_ERR As Integer = &H1D                 ' Alert Code (Cutter error)
@@ -149,36 +149,36 @@ Public Class Form1
         Dim fontBody As New Font("Arial", 12)
         Dim fontDescription As New Font("Arial", 9)
         ' 28.75 * 2 = 57.5 points.
-        Dim fontPrint As New Font("Courier New", 28.75 * 2)
+        Dim fontLogo As New Font("Courier New", 28.75 * 2)
 
         'print aligns center
         e.Graphics.DrawString(PRINTER_NAME, fontHead, Brushes.Blue, (e.PageBounds.Width - e.Graphics.MeasureString(PRINTER_NAME, fontHead).Width) / 2, 0)
         e.Graphics.DrawString("Color Inkjet Label Printer", fontBody, Brushes.Red, (e.PageBounds.Width - e.Graphics.MeasureString("Color Inkjet Label Printer", fontBody).Width) / 2, fontHead.GetHeight(e.Graphics))
 
-        Dim sizeOfString As Integer = 20
+        Dim textXpos As Integer = 20
 
         'print a description
-        e.Graphics.DrawString("EPSON TM-C3400, newly color inkjet printer can apply to ", fontDescription, Brushes.Black, sizeOfString, 3 * fontDescription.GetHeight(e.Graphics) + 50)
-        e.Graphics.DrawString("various market, healthcare, transportation, amusement, and", fontDescription, Brushes.Black, sizeOfString, 4 * fontDescription.GetHeight(e.Graphics) + 50)
-        e.Graphics.DrawString("logistics.", fontDescription, Brushes.Black, sizeOfString, 5 * fontDescription.GetHeight(e.Graphics) + 50)
-        e.Graphics.DrawString("TM-C3400 can realize a high speed and low running cost ", fontDescription, Brushes.Black, sizeOfString, 6 * fontDescription.GetHeight(e.Graphics) + 50)
-        e.Graphics.DrawString("with full color.", fontDescription, Brushes.Black, sizeOfString, 7 * fontDescription.GetHeight(e.Graphics) + 50)
+        e.Graphics.DrawString("EPSON TM-C3400, newly color inkjet printer can apply to ", fontDescription, Brushes.Black, textXpos, 3 * fontDescription.GetHeight(e.Graphics) + 50)
+        e.Graphics.DrawString("various market, healthcare, transportation, amusement, and", fontDescription, Brushes.Black, textXpos, 4 * fontDescription.GetHeight(e.Graphics) + 50)
+        e.Graphics.DrawString("logistics.", fontDescription, Brushes.Black, textXpos, 5 * fontDescription.GetHeight(e.Graphics) + 50)
+        e.Graphics.DrawString("TM-C3400 can realize a high speed and low running cost ", fontDescription, Brushes.Black, textXpos, 6 * fontDescription.GetHeight(e.Graphics) + 50)
+        e.Graphics.DrawString("with full color.", fontDescription, Brushes.Black, textXpos, 7 * fontDescription.GetHeight(e.Graphics) + 50)
 
         'print a graphic
-        Dim resize As Integer = CInt((e.PageBounds.Width - 300) / 2)
+        Dim imgXpos As Integer = CInt((e.PageBounds.Width - 300) / 2)
 
-        Dim sizey As Integer = CInt(8 * fontDescription.GetHeight(e.Graphics) + 50)
-        e.Graphics.DrawImage(pbGraphic.Image, resize, sizey, 300, 300)
+        Dim imgYpos As Integer = CInt(8 * fontDescription.GetHeight(e.Graphics) + 50)
+        e.Graphics.DrawImage(pbGraphic.Image, imgXpos, imgYpos, 300, 300)
 
         'print a new folder image
-        sizey = CInt(9 * fontDescription.GetHeight(e.Graphics) + 370)
-        e.Graphics.DrawString("{AEPSON TM-C3400", fontPrint, Brushes.Black, 20, sizey)
+        imgYpos = CInt(9 * fontDescription.GetHeight(e.Graphics) + 370)
+        e.Graphics.DrawString("{AEPSON TM-C3400", fontLogo, Brushes.Black, 20, imgYpos)
 
         'release the fonts
         fontHead.Dispose()
         fontBody.Dispose()
         fontDescription.Dispose()
-        fontPrint.Dispose()
+        fontLogo.Dispose()
 
         'there is no more page
         e.HasMorePages = False
@@ -348,7 +348,7 @@ Public Class Form1
         Dim struBaseStatusInfo As New EpsonNetSDK.INKSIDMSTATUS_02
         Dim pStringData As IntPtr, Data As IntPtr
         Dim strData As String
-        Dim lastValue As Integer
+        Dim iErrorCause As Integer
         Try
             iSize = 0
             ' Retrieve the printer status.
@@ -383,8 +383,8 @@ Public Class Form1
                     ' every later tick.
                     If bErrorHandled = False Then
                         bErrorHandled = True
-                        lastValue = struBaseStatusInfo.ErrorCode Mod 255
-                        Select Case lastValue
+                        iErrorCause = struBaseStatusInfo.ErrorCode Mod 255
+                        Select Case iErrorCause
                             Case PTR_ERR_COVER_OPEN
                                 MsgBox("Cover is open.", MsgBoxStyle.Exclamation, "Error")
                             Case PTR_ERR_PAPER_OUT
@@ -447,7 +447,7 @@ Public Class Form1
                 Marshal.StructureToPtr(specifiedInfo, pOption, False)
 
                 'Get the job information with specified info command
-                iErrorCode = EpsonNetSDK.ENSGetInformation(pPrnHandle, INFO_COMMAND2, pOption, pInfo, iSize)
+                iErrorCode = EpsonNetSDK.ENSGetInformation(pPrnHandle, SPECIFIED_INFO_COMMAND, pOption, pInfo, iSize)
 
                 If iErrorCode <> EpsonNetSDK.ERR_BASE Then
                     bFinishfg = True

@@ -195,7 +195,7 @@ Public Class Form1
         Dim fntArial_12 As New Font("Arial", 12)
         Dim fntArial_9 As New Font("Arial", 9)
         Dim fntCourier As New Font("Courier New", 57.5F)
-        Dim width As Integer
+        Dim textXpos As Integer
 
 
         ' Centred: x = (page width - text width) / 2. For example, (500 - 300) / 2 = 100.
@@ -207,15 +207,15 @@ Public Class Form1
         fntArial_12).Width) / 2, fntArial_20_U.GetHeight(e.Graphics))
 
 
-        width = 20
+        textXpos = 20
         e.Graphics.DrawString("EPSON TM-C3400, newly color inkjet printer can apply to ", _
-        fntArial_9, Brushes.Black, width, 3 * fntArial_9.GetHeight(e.Graphics) + 50)
+        fntArial_9, Brushes.Black, textXpos, 3 * fntArial_9.GetHeight(e.Graphics) + 50)
         e.Graphics.DrawString("various market, healthcare, transportation, amusement, and", _
-        fntArial_9, Brushes.Black, width, 4 * fntArial_9.GetHeight(e.Graphics) + 50)
-        e.Graphics.DrawString("logistics.", fntArial_9, Brushes.Black, width, 5 * fntArial_9.GetHeight(e.Graphics) + 50)
+        fntArial_9, Brushes.Black, textXpos, 4 * fntArial_9.GetHeight(e.Graphics) + 50)
+        e.Graphics.DrawString("logistics.", fntArial_9, Brushes.Black, textXpos, 5 * fntArial_9.GetHeight(e.Graphics) + 50)
         e.Graphics.DrawString("TM-C3400 can realize a high speed and low running cost ", _
-        fntArial_9, Brushes.Black, width, 6 * fntArial_9.GetHeight(e.Graphics) + 50)
-        e.Graphics.DrawString("with full color.", fntArial_9, Brushes.Black, width, 7 * fntArial_9.GetHeight(e.Graphics) + 50)
+        fntArial_9, Brushes.Black, textXpos, 6 * fntArial_9.GetHeight(e.Graphics) + 50)
+        e.Graphics.DrawString("with full color.", fntArial_9, Brushes.Black, textXpos, 7 * fntArial_9.GetHeight(e.Graphics) + 50)
 
         ' Print the picture.
         Dim imgXpos As Integer = (e.PageBounds.Width - 300) / 2
