@@ -190,7 +190,6 @@ Public Class Form1
         Dim iSize As Integer
         Dim pAlertNoticeData As IntPtr
         Dim struAlertNoticeData As New EpsonNetSDK.PRNALERTNOTICEDATA01
-        Dim pReturnNotificationHandle As IntPtr
         Try
             ' Set before any work, so a repeated notification or a timer tick cannot show a second
             ' alert for the same print.
@@ -226,7 +225,7 @@ Public Class Form1
                 tmrTimer.Stop()
 
                 ' Set the notification handle.
-                iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_END, 0, EpsonNetSDK.NTCMETHOD_WINMSG, pReturnNotificationHandle)
+                iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_END, 0, EpsonNetSDK.NTCMETHOD_WINMSG, IntPtr.Zero)
                 If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                     MsgBox("Failed to end notification.", MsgBoxStyle.Exclamation, "Error")
                     Exit Try
@@ -269,7 +268,6 @@ Public Class Form1
     'Closing form that releases the resources
     Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Dim iErrorcode As Integer
-        Dim pReturnNotificationHandle As IntPtr
 
         Try
             ' Stop the timer.
@@ -280,7 +278,7 @@ Public Class Form1
 
             ' Set the notification handle to null.
             If (bNotificationSet) Then
-                iErrorcode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_END, 0, EpsonNetSDK.NTCMETHOD_WINMSG, pReturnNotificationHandle)
+                iErrorcode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_END, 0, EpsonNetSDK.NTCMETHOD_WINMSG, IntPtr.Zero)
             End If
 
             ' Close the printer communication.
@@ -307,7 +305,6 @@ Public Class Form1
     'The timer's tick handler
     Private Sub tmrTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrTimer.Tick
         Dim iErrorCode As Integer = EpsonNetSDK.ERR_BASE
-        Dim pReturnNotificationHandle As IntPtr
         Try
             'Check the information of the job in the print queue
             JobStatus_Check()
@@ -325,7 +322,7 @@ Public Class Form1
                 tmrTimer.Stop()
                 ' Set the notification handle.
                 If bNotificationSet Then
-                    iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_END, 0, EpsonNetSDK.NTCMETHOD_WINMSG, pReturnNotificationHandle)
+                    iErrorCode = EpsonNetSDK.ENSSetNotification(pPrnHandle, EpsonNetSDK.NTCTYPE_PRINTERALERT, EpsonNetSDK.NTCCMD_END, 0, EpsonNetSDK.NTCMETHOD_WINMSG, IntPtr.Zero)
                     If (iErrorCode <> EpsonNetSDK.ERR_BASE) Then
                         MsgBox("Failed to end notification.", MsgBoxStyle.Exclamation, "Error")
                         Exit Sub
@@ -346,19 +343,17 @@ Public Class Form1
         Dim iSize As Integer
         Dim pStruBaseStatusInfo As IntPtr
         Dim struBaseStatusInfo As New EpsonNetSDK.INKSIDMSTATUS_02
-        Dim pStringData As IntPtr, Data As IntPtr
-        Dim strData As String
+        Dim pStringData As IntPtr
         Dim iErrorCause As Integer
         Try
             iSize = 0
             ' Retrieve the printer status.
-            strData = "STRUCTURE=INKSIDMSTATUS_02"
-            pStringData = Marshal.StringToHGlobalAnsi(strData)
+            pStringData = Marshal.StringToHGlobalAnsi("STRUCTURE=INKSIDMSTATUS_02")
 
 
             ' The first call passes no buffer and a size of 0. On ERR_BUFFERSIZE a buffer is
             ' allocated with the size now in iSize, and the call is repeated.
-            iErrorCode = EpsonNetSDK.ENSGetInformation(pPrnHandle, INFO_COMMAND, pStringData, Data, iSize)
+            iErrorCode = EpsonNetSDK.ENSGetInformation(pPrnHandle, INFO_COMMAND, pStringData, IntPtr.Zero, iSize)
             If iErrorCode = EpsonNetSDK.ERR_BUFFERSIZE Then
                 pStruBaseStatusInfo = Marshal.AllocCoTaskMem(iSize)
                 iErrorCode = EpsonNetSDK.ENSGetInformation(pPrnHandle, INFO_COMMAND, pStringData, pStruBaseStatusInfo, iSize)

@@ -13,7 +13,6 @@ namespace Program06
         private void ButtonSearch_Click(object sender, System.EventArgs e)
         {
             string PrnPath = "EPSONAB1681";
-            System.IntPtr oHandle;
 
             if (EpsonNetSDK.ENSInitialize() == EpsonNetSDK.ERR_BASE)
             {
@@ -59,8 +58,6 @@ namespace Program06
                 // uninitialized until the SDK fills it. The false argument is correct because the
                 // buffer held no earlier structure whose fields would need freeing.
                 Marshal.StructureToPtr(StatusHeader, StatusBuff, false);
-                // oHandle keeps a copy of the handle, but nothing else reads it.
-                oHandle = PrnHandle;
 
                 // The record below is read only when the call succeeded.
                 ret = EpsonNetSDK.ENSGetInformation(
