@@ -6,7 +6,7 @@ Imports System
 Namespace My.Resources
     
     '''<summary>
-    '''  ä“’èÇ≥ÇÍÇΩÇ∑ÇÈÇ…ï∂éöóÒÇÃÉçÅ[ÉJÉãÉCÉYÉhÅ@ÉäÉ\Å[ÉXÇ»Ç«ÅB
+    '''  A strongly-typed resource class, for looking up localized strings, etc.
     '''</summary>
     <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "2.0.0.0"),  _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
@@ -18,7 +18,7 @@ Namespace My.Resources
         Private resourceCulture As Global.System.Globalization.CultureInfo
         
         '''<summary>
-        '''  ÇΩÇﬂÇ´ÇÃÉLÉÉÉbÉVÉÖ Instance Ç≤ãLéZéZçáÇΩÇé¿ëïÅÇΩÇ∑ÅB
+        '''  Returns the cached ResourceManager instance used by this class.
         '''</summary>
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
         Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
@@ -32,7 +32,8 @@ Namespace My.Resources
         End Property
         
         '''<summary>
-        '''  Ç∑Ç◊ÇƒÇÃÉäÉ\Å[ÉXÉãÉbÉNÉAÉbÉvÉXÇ≈åªç›ÇÃÉXÉåÉbÉhÇÃ CurrentUICulture ÉvÉçÉpÉeÉBÇí¥âﬂÉçÅ[ÉhÇµÇ‹Ç∑ÅB
+        '''  Overrides the current thread's CurrentUICulture property for all
+        '''  resource lookups using this strongly typed resource class.
         '''</summary>
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
         Friend Property Culture() As Global.System.Globalization.CultureInfo
